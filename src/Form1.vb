@@ -370,6 +370,7 @@ Public Class Form1
 
         g.DrawLine(Pens.Black, 0, 100, 300, 100)
         g.DrawLine(Pens.Black, 0, 0, 0, 200)
+        g.Dispose()
 
 
     End Sub
