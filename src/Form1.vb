@@ -93,7 +93,7 @@ Public Class Form1
     Function bud(ByVal tl As Single, ByVal tr As Single) As Single
 
         Dim i As Integer
-        Dim a, b, c As Single
+        Dim b, c As Single
         Dim d, e As Single
         Dim th1(100) As Single
 
