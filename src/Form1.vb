@@ -123,7 +123,7 @@ Public Class Form1
         Dim tsrate(99) As Single
         Dim tl, tr, di, dr As Single
         Dim k, m As Single
-        Dim t, tsmax, tsminus, tlnew, sizestep, tlcost, exps As Single
+        Dim t, tsmax, tsminus, tlnew, tlcost, exps As Single
         Dim l, s, lcx As Single
         Dim i, ct, l1, s1 As Single
         Dim lst(100, 3, 3) As Single
@@ -151,9 +151,8 @@ Public Class Form1
         tr = trs(tl)
 
         For i = 1 To 100
-            sizestep = th1(i)
-            rsample(i) = th1(i) * lx(sizestep, tl, tr)
-            sample(i) = cx(sizestep, tl, tr)
+            rsample(i) = th1(i) * lx(th1(i), tl, tr)
+            sample(i) = cx(th1(i), tl, tr)
         Next i
 
         For ct = 1 To 1000
