@@ -123,7 +123,7 @@ Public Class Form1
         Dim tsrate(99) As Single
         Dim tl, tr, di, dr As Single
         Dim k, m As Single
-        Dim t, tsmax, tsminus, tlnew, tlcost, exps As Single
+        Dim t, tsmax, bestl1, tlnew, tlcost, bests1 As Single
         Dim l, s, lcx As Single
         Dim i, ct, l1, s1 As Single
         Dim lst(100, 3, 3) As Single
@@ -255,8 +255,8 @@ Public Class Form1
 
                                     ' Strict > keeps the first best move on ties. All updates test
                                     ' the old tsmax, so tsmax must change last.
-                                    If tlnew > tsmax Then tsminus = l1
-                                    If tlnew > tsmax Then exps = s1
+                                    If tlnew > tsmax Then bestl1 = l1
+                                    If tlnew > tsmax Then bests1 = s1
                                     If tlnew > tsmax Then tsmax = tlnew
 
                                 Next s1
@@ -265,8 +265,8 @@ Public Class Form1
 
                             If y > 50 Then tsmax = -999
 
-                            tbl(ctr, l + 1, s + 1, m + 10) = tsminus
-                            tbr(ctr, l + 1, s + 1, m + 10) = exps
+                            tbl(ctr, l + 1, s + 1, m + 10) = bestl1
+                            tbr(ctr, l + 1, s + 1, m + 10) = bests1
                             tbs(ctr, l + 1, s + 1, m + 10) = lcx
                             temp1(ctr, l + 1, s + 1, m + 10) = tsmax
 
@@ -296,8 +296,8 @@ Public Class Form1
 
                             If tlnew > tsmax Then tlnewsample(ctr) = l
                             If tlnew > tsmax Then sr(ctr) = s
-                            If tlnew > tsmax Then tsminus = l1
-                            If tlnew > tsmax Then exps = s1
+                            If tlnew > tsmax Then bestl1 = l1
+                            If tlnew > tsmax Then bests1 = s1
                             If tlnew > tsmax Then tsmax = tlnew
 
                         Next s1
@@ -308,8 +308,8 @@ Public Class Form1
 
             balroute(100) = tlnewsample(100)
             bestpath(100) = sr(100)
-            balroute(99) = tsminus
-            bestpath(99) = exps
+            balroute(99) = bestl1
+            bestpath(99) = bests1
             ' State index at level 99 for the final move. The +1 and +10 below shift moves in
             ' -1..1 and states in -10..10 into array bounds.
             tot(99) = tlnewsample(100) - sr(100)
