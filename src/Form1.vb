@@ -136,8 +136,8 @@ Public Class Form1
         Dim rsample(100) As Single
         Dim balroute(100) As Single
 
-        Dim sr(100) As Single
-        Dim tlnewsample(100) As Single
+        Dim bests(100) As Single
+        Dim bestl(100) As Single
         Dim tot(100) As Single
         Dim bestpath(100) As Single
         Dim ctr As Single
@@ -294,8 +294,8 @@ Public Class Form1
                             If tlcost > d Then tlnew = -999
                             If y = 1 Then tlnew = -999
 
-                            If tlnew > tsmax Then tlnewsample(ctr) = l
-                            If tlnew > tsmax Then sr(ctr) = s
+                            If tlnew > tsmax Then bestl(ctr) = l
+                            If tlnew > tsmax Then bests(ctr) = s
                             If tlnew > tsmax Then bestl1 = l1
                             If tlnew > tsmax Then bests1 = s1
                             If tlnew > tsmax Then tsmax = tlnew
@@ -306,13 +306,13 @@ Public Class Form1
                 Next s
             Next l
 
-            balroute(100) = tlnewsample(100)
-            bestpath(100) = sr(100)
+            balroute(100) = bestl(100)
+            bestpath(100) = bests(100)
             balroute(99) = bestl1
             bestpath(99) = bests1
             ' State index at level 99 for the final move. The +1 and +10 below shift moves in
             ' -1..1 and states in -10..10 into array bounds.
-            tot(99) = tlnewsample(100) - sr(100)
+            tot(99) = bestl(100) - bests(100)
 
             ctr = 1
             Do While ctr <= 98
